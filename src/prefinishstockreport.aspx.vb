@@ -584,7 +584,7 @@ Partial Public Class Inventory_PrefinishStockReport
 
         strHTMLBuilder.Append("<th style=""width:2%;""></th>")
 
-        If displayOrderAmountPrefinish Then
+        If chkDisplayByDate.Checked Then
             strHTML = InventoryUtil.GetLangText(ListLangData, 11, "Document Date")
             strHTMLBuilder.Append("<th nowrap=""nowrap"" style=""width:12%;"">" & strHTML & "</th>")
         Else
