@@ -40,38 +40,31 @@ Namespace POSInventoryPOROModule
 
 #Region "Prefinish Material Group, Dept"
         Public Function Material_ListPrefinishMaterialGroup(ByVal docData As Document_Data, ByVal listGroup As List(Of ListMaterialGroup_Data), ByRef errMsg As String) As Boolean
-            Try
-                For Each dr As DataRow In ListPrefinish("g.MaterialGroupID, g.MaterialGroupName", -1, docData).Rows
-                    listGroup.Add(New ListMaterialGroup_Data With {.MaterialGroupID = dr("MaterialGroupID"), .MaterialGroupName = dr("MaterialGroupName")})
-                Next
-                Return True
-            Catch ex As Exception
-                errMsg = ex.Message
-                Return False
-            End Try
+            Return ListPrefinish("g.MaterialGroupID, g.MaterialGroupName", -1, docData, listGroup, errMsg,
+                                 Function(dr) New ListMaterialGroup_Data With {.MaterialGroupID = dr("MaterialGroupID"), .MaterialGroupName = dr("MaterialGroupName")})
         End Function
 
         Public Function Material_ListPrefinishMaterialDept(ByVal materialGroupID As Integer, ByVal docData As Document_Data, ByVal listDept As List(Of ListMaterialDept_Data), ByRef errMsg As String) As Boolean
+            Return ListPrefinish("d.MaterialDeptID, d.MaterialDeptName", materialGroupID, docData, listDept, errMsg,
+                                 Function(dr) New ListMaterialDept_Data With {.MaterialDeptID = dr("MaterialDeptID"), .MaterialDeptName = dr("MaterialDeptName")})
+        End Function
+
+        'Adds to the list the columns asked for, of the groups and depts that hold prefinish materials, by name;
+        'materialGroupID -1 is every group, and docData.GroupOfMaterialUseInThisDocument, where set, lists the groups allowed
+        Private Function ListPrefinish(Of T)(ByVal strColumns As String, ByVal materialGroupID As Integer, ByVal docData As Document_Data, ByVal list As List(Of T),
+                                             ByRef errMsg As String, ByVal toItem As Func(Of DataRow, T)) As Boolean
             Try
-                For Each dr As DataRow In ListPrefinish("d.MaterialDeptID, d.MaterialDeptName", materialGroupID, docData).Rows
-                    listDept.Add(New ListMaterialDept_Data With {.MaterialDeptID = dr("MaterialDeptID"), .MaterialDeptName = dr("MaterialDeptName")})
-                Next
+                list.AddRange(objDB.List("SELECT DISTINCT " & strColumns & " FROM materialgroup g" &
+                    " INNER JOIN materialdept d ON d.MaterialGroupID = g.MaterialGroupID" &
+                    " INNER JOIN materials m ON m.MaterialDeptID = d.MaterialDeptID" &
+                    " WHERE m.IsPrefinish = 1 AND (@p0 = -1 OR g.MaterialGroupID = @p0)" &
+                    " AND (@p1 = '' OR FIND_IN_SET(g.MaterialGroupID, @p1)) ORDER BY 2",
+                    objCnn, materialGroupID, docData.GroupOfMaterialUseInThisDocument).Rows.Cast(Of DataRow).Select(toItem))
                 Return True
             Catch ex As Exception
                 errMsg = ex.Message
                 Return False
             End Try
-        End Function
-
-        'The columns asked for, of the groups and depts that hold prefinish materials, by name;
-        'materialGroupID -1 is every group, and docData.GroupOfMaterialUseInThisDocument, where set, lists the groups allowed
-        Private Function ListPrefinish(ByVal strColumns As String, ByVal materialGroupID As Integer, ByVal docData As Document_Data) As DataTable
-            Return objDB.List("SELECT DISTINCT " & strColumns & " FROM materialgroup g" &
-                " INNER JOIN materialdept d ON d.MaterialGroupID = g.MaterialGroupID" &
-                " INNER JOIN materials m ON m.MaterialDeptID = d.MaterialDeptID" &
-                " WHERE m.IsPrefinish = 1 AND (@p0 = -1 OR g.MaterialGroupID = @p0)" &
-                " AND (@p1 = '' OR FIND_IN_SET(g.MaterialGroupID, @p1)) ORDER BY 2",
-                objCnn, materialGroupID, docData.GroupOfMaterialUseInThisDocument)
         End Function
 #End Region
 
