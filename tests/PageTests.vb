@@ -65,16 +65,21 @@ Public Class PageTests
     End Function
 
     Private Function ViewMarch(ParamArray changes() As String) As String()
-        Return Rows(PostBack("btnSearch", {"cboStartDate_Day", "1", "cboStartDate_Month", "3", "cboStartDate_Year", CStr(y), "cboEndDate_Day", "31",
+        Return Report(PostBack("btnSearch", {"cboStartDate_Day", "1", "cboStartDate_Month", "3", "cboStartDate_Year", CStr(y), "cboEndDate_Day", "31",
                                            "cboEndDate_Month", "3", "cboEndDate_Year", CStr(y)}.Concat(changes).ToArray()))
     End Function
 
-    'The rows of the report (or of the list that id names), a row its cells' texts joined by |
-    Private Function Rows(html As String, Optional id As String = "responseText") As String()
-        Dim part As String = Regex.Match(html, "id=""" & id & """.*?</(div|select)>", RegexOptions.Singleline).Value
-        If id <> "responseText" Then Return Regex.Matches(part, "<option( selected=""selected"")? value=""[^""]*"">([^<]*)").Cast(Of Match).Select(Function(m) m.Groups(1).Value & m.Groups(2).Value).ToArray()
+    'The rows of the report, a row its cells' texts joined by |
+    Private Function Report(html As String) As String()
+        Dim part As String = Regex.Match(html, "<table class=""adminlist"".*</table>", RegexOptions.Singleline).Value
         Return Regex.Matches(part, "<tr[^>]*>(.*?)</tr>").Cast(Of Match).Select(Function(r) String.Join("|",
             Regex.Matches(r.Groups(1).Value, "<t[hd][^>]*>(.*?)</t[hd]>").Cast(Of Match).Select(Function(c) Regex.Replace(c.Groups(1).Value, "<[^>]+>", "")))).ToArray()
+    End Function
+
+    'The texts of a list's options, the selected one marked
+    Private Function Options(id As String) As String()
+        Dim part As String = Regex.Match(page, "id=""" & id & """.*?</select>", RegexOptions.Singleline).Value
+        Return Regex.Matches(part, "<option( selected=""selected"")? value=""[^""]*"">([^<]*)").Cast(Of Match).Select(Function(m) m.Groups(1).Value & m.Groups(2).Value).ToArray()
     End Function
 
     <Fact>
@@ -82,20 +87,20 @@ Public Class PageTests
         Open(PageUrl.Replace("InvenID=1", "InvenID=2"))
         Assert.Contains("<span id=""lblHeader"">Prefinish Report by Production Item</span>", page)
         Assert.Contains(">View Report</button>", page)
-        Assert.Equal({"Main Store", " selected=""selected""Kitchen"}, Rows(page, "cboInventory"))
-        Assert.Equal({" selected=""selected""----- All Group -----", "Meat", "Vegetable"}, Rows(page, "cboMaterialGroup"))
-        Assert.Equal({"----- All Dept -----", "Chicken", "Leaf", "Pork"}, Rows(page, "cboMaterialDept"))
-        Assert.Contains(" selected=""selected""1", Rows(page, "cboStartDate_Day"))
-        Assert.Contains(" selected=""selected""" & Now.Day, Rows(page, "cboEndDate_Day"))
-        Assert.Contains(" selected=""selected""" & Now.ToString("MMMM"), Rows(page, "cboEndDate_Month"))
-        Assert.Equal(12, Rows(page, "cboStartDate_Year").Length)
-        Assert.Equal({"|Material Code|Material Name|Amount|Unit Name"}, Rows(page))
+        Assert.Equal({"Main Store", " selected=""selected""Kitchen"}, Options("cboInventory"))
+        Assert.Equal({" selected=""selected""----- All Group -----", "Meat", "Vegetable"}, Options("cboMaterialGroup"))
+        Assert.Equal({"----- All Dept -----", "Chicken", "Leaf", "Pork"}, Options("cboMaterialDept"))
+        Assert.Contains(" selected=""selected""1", Options("cboStartDate_Day"))
+        Assert.Contains(" selected=""selected""" & Now.Day, Options("cboEndDate_Day"))
+        Assert.Contains(" selected=""selected""" & Now.ToString("MMMM"), Options("cboEndDate_Month"))
+        Assert.Equal(12, Options("cboStartDate_Year").Length)
+        Assert.Equal({"|Material Code|Material Name|Amount|Unit Name"}, Report(page))
     End Sub
 
     <Fact>
     Public Sub ChangingTheGroupNarrowsTheDepts()
         PostBack("cboMaterialGroup", "cboMaterialGroup", "1")
-        Assert.Equal({"----- All Dept -----", "Chicken", "Pork"}, Rows(page, "cboMaterialDept"))
+        Assert.Equal({"----- All Dept -----", "Chicken", "Pork"}, Options("cboMaterialDept"))
     End Sub
 
     <Fact>
@@ -141,14 +146,14 @@ Public Class PageTests
         Open(PageUrl.Replace("LangID=2", "LangID=1"))
         Assert.Contains("<span id=""lblHeader"">รายงานการแปรรูป แสดงตามรายการผลิต</span>", page)
         Assert.Contains(">ดูรายงาน</button>", page)
-        Assert.Contains("มีนาคม", Rows(page, "cboEndDate_Month"))
-        Assert.Contains(" selected=""selected""" & (y + 543), Rows(page, "cboEndDate_Year"))
+        Assert.Contains("มีนาคม", Options("cboEndDate_Month"))
+        Assert.Contains(" selected=""selected""" & (y + 543), Options("cboEndDate_Year"))
     End Sub
 
     <Fact>
     Public Sub AStaffRoleWithNoInventoryCannotViewTheReport()
         Open(PageUrl.Replace("StaffRoleID=2", "StaffRoleID=9"))
-        Assert.Empty(Rows(page, "cboInventory"))
+        Assert.Empty(Options("cboInventory"))
         Assert.Matches("<button[^>]*id=""btnSearch""[^>]*disabled=""disabled""", page)
     End Sub
 
