@@ -114,6 +114,10 @@ Partial Public Class Inventory_PrefinishStockReport
         End If
     End Sub
 
+    Protected Sub Page_Unload(sender As Object, e As EventArgs) Handles Me.Unload
+        objCnn.Close()
+    End Sub
+
     Sub SetLanguage()
         Try
             Dim idx As Integer = 0
@@ -343,8 +347,8 @@ Partial Public Class Inventory_PrefinishStockReport
         Dim FromDocDate, ToDocDate As Date
         Dim documentTypeProperty As POSInventoryPOROModule.DocumentTypeProperty_Data
 
-        FromDocDate = New Date(cboStartDate_Year.SelectedValue, cboStartDate_Month.SelectedValue, cboStartDate_Day.SelectedValue)
-        ToDocDate = New Date(cboEndDate_Year.SelectedValue, cboEndDate_Month.SelectedValue, cboEndDate_Day.SelectedValue)
+        FromDocDate = New Date(cboStartDate_Year.SelectedValue, cboStartDate_Month.SelectedValue, Math.Min(CInt(cboStartDate_Day.SelectedValue), Date.DaysInMonth(cboStartDate_Year.SelectedValue, cboStartDate_Month.SelectedValue)))
+        ToDocDate = New Date(cboEndDate_Year.SelectedValue, cboEndDate_Month.SelectedValue, Math.Min(CInt(cboEndDate_Day.SelectedValue), Date.DaysInMonth(cboEndDate_Year.SelectedValue, cboEndDate_Month.SelectedValue)))
 
         Dim inventoryId As Integer = cboInventory.SelectedValue
 
@@ -373,7 +377,7 @@ Partial Public Class Inventory_PrefinishStockReport
 
         Dim strHTMLBuilder As New StringBuilder()
         Dim i As Integer = 0
-        strHTMLBuilder.Append("<table class=""adminlist"" cellspacing""1"">")
+        strHTMLBuilder.Append("<table class=""adminlist"" cellspacing=""1"">")
 
         Dim numberOfColumnPrefinish As Integer = 5
         If displayOrderAmountPrefinish = True Then
@@ -384,7 +388,7 @@ Partial Public Class Inventory_PrefinishStockReport
         strHTMLBuilder.Append("<thead>")
         strHTML = CreatePrefinishReportColumn(displayOrderAmountPrefinish)
         strHTMLBuilder.Append(strHTML)
-        strHTMLBuilder.Append("<thead>")
+        strHTMLBuilder.Append("</thead>")
 
         strHTMLBuilder.Append("<tbody>")
 
@@ -441,7 +445,7 @@ Partial Public Class Inventory_PrefinishStockReport
                     strHTMLBuilder.Append("<td style=""text-align:center;""  >" & strHTML & "</td>")
                 End If
 
-                strHTML = xDt.Rows(i - 1).Item("UnitLargeName")
+                strHTML = HttpUtility.HtmlEncode(xDt.Rows(i - 1).Item("UnitLargeName"))
                 strHTMLBuilder.Append("<td style=""text-align:left;"">" & strHTML & "</td>")
                 strHTMLBuilder.Append("</tr>")
 
@@ -462,7 +466,7 @@ Partial Public Class Inventory_PrefinishStockReport
                     strHTML = ""
                     strHTMLBuilder.Append("<td style=""text-align:left;"">" & strHTML & "</td>")
 
-                    strHTML = xDt.Rows(i).Item("MaterialCode") & " : " & xDt.Rows(i).Item("MaterialName")
+                    strHTML = HttpUtility.HtmlEncode(xDt.Rows(i).Item("MaterialCode") & " : " & xDt.Rows(i).Item("MaterialName"))
                     strHTMLBuilder.Append("<td style=""text-align:left;"" colspan=""" & numberOfColumnPrefinish & """><b>" & strHTML & "</b></td>")
 
                     strHTMLBuilder.Append("</tr>")
@@ -487,7 +491,7 @@ Partial Public Class Inventory_PrefinishStockReport
             strHTMLBuilder.Append("<td style=""text-align:center;"">" & strHTML & "</td>")
 
             If Not isDiffDisplay Then
-                strHTML = xDt.Rows(i).Item("MaterialCode")
+                strHTML = HttpUtility.HtmlEncode(xDt.Rows(i).Item("MaterialCode"))
                 strHTMLBuilder.Append("<td style=""text-align:left;"">" & strHTML & "</td>")
             Else
                 Dim travelDocumentDate As DateTime = CDate(xDt.Rows(i).Item("DocumentDate"))
@@ -495,7 +499,7 @@ Partial Public Class Inventory_PrefinishStockReport
                 strHTMLBuilder.Append("<td style=""text-align:left;"">" & strHTML & "</td>")
             End If
 
-            strHTML = xDt.Rows(i).Item("MaterialName")
+            strHTML = HttpUtility.HtmlEncode(xDt.Rows(i).Item("MaterialName"))
             strHTMLBuilder.Append("<td style=""text-align:left;"">" & strHTML & "</td>")
 
             If displayOrderAmountPrefinish Then
@@ -542,7 +546,7 @@ Partial Public Class Inventory_PrefinishStockReport
                 strHTMLBuilder.Append("<td style=""text-align:center;"">" & strHTML & "</td>")
             End If
 
-            strHTML = xDt.Rows(i).Item("UnitLargeName")
+            strHTML = HttpUtility.HtmlEncode(xDt.Rows(i).Item("UnitLargeName"))
             strHTMLBuilder.Append("<td style=""text-align:left;"">" & strHTML & "</td>")
             strHTMLBuilder.Append("</tr>")
 
@@ -644,7 +648,7 @@ Partial Public Class Inventory_PrefinishStockReport
             no_left = 25
         End If
 
-        strHTMLBuilder.Append("<table class=""adminlist"" cellspacing""1"">")
+        strHTMLBuilder.Append("<table class=""adminlist"" cellspacing=""1"">")
         Dim strHTML As String
 
         strHTMLBuilder.Append("<thead>")

@@ -28,7 +28,7 @@ Public Class PageTests
         Open(PageUrl)
     End Sub
 
-    Private Sub Run(sql As String, ParamArray values() As Object)
+    Private Function Run(sql As String, ParamArray values() As Object) As Object
         Dim config = XDocument.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "src", "Web.config"))
         Using cnn As New MySqlConnection(config...<add>.First(Function(x) x.@name = "POS").@connectionString)
             cnn.Open()
@@ -36,9 +36,9 @@ Public Class PageTests
             For i = 0 To values.Length - 1
                 cmd.Parameters.AddWithValue("@p" & i, values(i))
             Next
-            cmd.ExecuteNonQuery()
+            Return cmd.ExecuteScalar()
         End Using
-    End Sub
+    End Function
 
     Private Sub Open(address As String)
         url = address
@@ -95,6 +95,11 @@ Public Class PageTests
         Assert.Contains(" selected=""selected""" & Now.ToString("MMMM"), Options("cboEndDate_Month"))
         Assert.Equal(12, Options("cboStartDate_Year").Length)
         Assert.Equal({"|Material Code|Material Name|Amount|Unit Name"}, Report(page))
+        'Each load hands its connection back, so ten loads keep no ten open
+        For n = 1 To 10
+            Open(PageUrl)
+        Next
+        Assert.InRange(CInt(Run("SELECT VARIABLE_VALUE FROM information_schema.GLOBAL_STATUS WHERE VARIABLE_NAME = 'THREADS_CONNECTED'")), 1, 4)
     End Sub
 
     <Fact>
@@ -105,8 +110,11 @@ Public Class PageTests
 
     <Fact>
     Public Sub ViewReportSumsThePrefinishDocumentsOfTheInventoryAndDates()
-        Assert.Equal({"|Material Code|Material Name|Amount|Unit Name", "1.|M001|Pork slice|2.00|kg", "2.|M002|Chicken cut|2.00|box",
-                      "3.|V001|Leaf mix|4.00|bag", ""}, ViewMarch())
+        Dim march = {"|Material Code|Material Name|Amount|Unit Name", "1.|M001|Pork slice|2.00|kg", "2.|M002|Chicken cut|2.00|box",
+                      "3.|V001|Leaf mix|4.00|bag", ""}
+        Assert.Equal(march, ViewMarch())
+        'The 31st of a 30-day month is its last day
+        Assert.Equal(march, ViewMarch("cboEndDate_Month", "4"))
     End Sub
 
     <Fact>
@@ -129,8 +137,9 @@ Public Class PageTests
 
     <Fact>
     Public Sub DisplayByDateShowsEachDateUnderTheMaterialWithItsSummary()
-        Assert.Equal({"|Document Date|Material Name|Amount|Unit Name", "|M001 : Pork slice", "1.|05/03/" & y & "|Pork slice|1.50|kg",
-                      "2.|10/03/" & y & "|Pork slice|0.50|kg", "||Summary|2.00|kg", ""}, ViewMarch("chkDisplayByDate", "on", "txtMaterialCode", "M001"))
+        Run("UPDATE materials SET MaterialName = 'Pork <slice>' WHERE MaterialID = 1")
+        Assert.Equal({"|Document Date|Material Name|Amount|Unit Name", "|M001 : Pork &lt;slice&gt;", "1.|05/03/" & y & "|Pork &lt;slice&gt;|1.50|kg",
+                      "2.|10/03/" & y & "|Pork &lt;slice&gt;|0.50|kg", "||Summary|2.00|kg", ""}, ViewMarch("chkDisplayByDate", "on", "txtMaterialCode", "M001"))
     End Sub
 
     <Fact>
