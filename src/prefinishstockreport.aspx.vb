@@ -352,7 +352,7 @@ Partial Public Class Inventory_PrefinishStockReport
 
         Dim inventoryId As Integer = cboInventory.SelectedValue
 
-        documentTypeProperty = objInv.GetDocumentTypePropertyData(12)
+        documentTypeProperty = objInv.GetDocumentTypePropertyData(documentTypeID)
 
         isDiffDisplay = chkDisplayByDate.Checked
 
@@ -631,7 +631,7 @@ Partial Public Class Inventory_PrefinishStockReport
 
         Dim documentTypeProperty As POSInventoryPOROModule.DocumentTypeProperty_Data
 
-        documentTypeProperty = objInv.GetDocumentTypePropertyData(12)
+        documentTypeProperty = objInv.GetDocumentTypePropertyData(documentTypeID)
 
         Dim displayOrderAmountPrefinish As Boolean = documentTypeProperty.HasOrderAmountDocumentForPrefinish
         Dim numberOfColumnPrefinish As Integer = 4
