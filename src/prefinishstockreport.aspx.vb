@@ -161,7 +161,7 @@ Partial Public Class Inventory_PrefinishStockReport
         cboMaterialGroup.Items.Clear()
         lsTmp = New ListItem()
         lsTmp.Text = InventoryUtil.GetLangText(ListLangData, 9, "----- All Group -----")
-        lsTmp.Value = CInt(-1)
+        lsTmp.Value = -1
         cboMaterialGroup.Items.Add(lsTmp)
 
         If objInv.Material_ListPrefinishMaterialGroup(docData, ListMG, errMsg) Then
@@ -192,7 +192,7 @@ Partial Public Class Inventory_PrefinishStockReport
         cboMaterialDept.Items.Clear()
         lsTmp = New ListItem()
         lsTmp.Text = InventoryUtil.GetLangText(ListLangData, 10, "----- All Dept -----")
-        lsTmp.Value = CInt(-1)
+        lsTmp.Value = -1
         cboMaterialDept.Items.Add(lsTmp)
 
         If objInv.Material_ListPrefinishMaterialDept(materialGroupID, docData, listDept, errMsg) Then
@@ -680,7 +680,7 @@ Partial Public Class Inventory_PrefinishStockReport
             .Response.Charset = "utf-8"
             .Response.ContentEncoding = System.Text.Encoding.GetEncoding("utf-8")
             .Response.AppendHeader("Content-Disposition", "attachment; filename=" + fileName + ".xls")
-            .Response.Write(html.ToString())
+            .Response.Write(html)
             .Response.End()
         End With
     End Sub
