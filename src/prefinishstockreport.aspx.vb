@@ -107,7 +107,7 @@ Partial Public Class Inventory_PrefinishStockReport
             LoadDateInCombo()
             LoadInventoryIntoCombo()
             LoadMaterialGroup()
-            LoadMeterialDept(docData, cboMaterialGroup.SelectedValue)
+            LoadMaterialDept(docData, cboMaterialGroup.SelectedValue)
 
             InitialPrefinishStockReportColumn()
 
@@ -177,8 +177,8 @@ Partial Public Class Inventory_PrefinishStockReport
     End Sub
 #End Region
 
-#Region "LoadMeterialDept"
-    Private Sub LoadMeterialDept(ByVal docData As POSInventoryPOROModule.Document_Data, ByVal materialGroupID As Integer)
+#Region "LoadMaterialDept"
+    Private Sub LoadMaterialDept(ByVal docData As POSInventoryPOROModule.Document_Data, ByVal materialGroupID As Integer)
         Dim idx As Integer
         Dim lsTmp As ListItem
         Dim listDept As New List(Of ListMaterialDept_Data)
@@ -208,7 +208,7 @@ Partial Public Class Inventory_PrefinishStockReport
 
 #Region "cboMaterialGroup_SelectedIndexChanged"
     Protected Sub cboMaterialGroup_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboMaterialGroup.SelectedIndexChanged
-        LoadMeterialDept(docData, cboMaterialGroup.SelectedValue)
+        LoadMaterialDept(docData, cboMaterialGroup.SelectedValue)
     End Sub
 #End Region
 
@@ -338,7 +338,7 @@ Partial Public Class Inventory_PrefinishStockReport
 #Region "Display Prefinish Stock Report"
 
     Private Function DisplayPrefinishStockReport() As String
-        Dim isDiffDisplay As Boolean
+        Dim displayByDate As Boolean
         Dim isForGroupRow As Boolean
         Dim oldMaterialId As Integer
         Dim totalOrderSmallAmount, totalSmallAmount, preSubTotalSmallAmount, subTotalSmallAmount, diffAmount As Decimal
@@ -354,7 +354,7 @@ Partial Public Class Inventory_PrefinishStockReport
 
         documentTypeProperty = objInv.GetDocumentTypePropertyData(documentTypeID)
 
-        isDiffDisplay = chkDisplayByDate.Checked
+        displayByDate = chkDisplayByDate.Checked
 
         Dim displayOrderAmountPrefinish As Boolean = documentTypeProperty.HasOrderAmountDocumentForPrefinish
 
@@ -373,7 +373,7 @@ Partial Public Class Inventory_PrefinishStockReport
         End If
 
         Dim xDt As DataTable
-        xDt = objInv.PrefinishDocument_GetReportByMaterial(FromDocDate, ToDocDate, inventoryId, searchMaterialGroup, searchMaterialDept, Trim(txtMaterialCode.Text), displayOrderAmountPrefinish, isDiffDisplay)
+        xDt = objInv.PrefinishDocument_GetReportByMaterial(FromDocDate, ToDocDate, inventoryId, searchMaterialGroup, searchMaterialDept, Trim(txtMaterialCode.Text), displayOrderAmountPrefinish, displayByDate)
 
         Dim strHTMLBuilder As New StringBuilder()
         Dim i As Integer = 0
@@ -394,7 +394,7 @@ Partial Public Class Inventory_PrefinishStockReport
 
         Dim No_Row As Integer = 0
         For i = 0 To xDt.Rows.Count
-            If isDiffDisplay = False Then
+            If displayByDate = False Then
                 isForGroupRow = False
             Else
                 If i = 0 Then
@@ -459,7 +459,7 @@ Partial Public Class Inventory_PrefinishStockReport
 
             If xDt.Rows(i).Item("UnitSmallRatio") = 0 Then xDt.Rows(i).Item("UnitSmallRatio") = 1
 
-            If isDiffDisplay = True Then
+            If displayByDate = True Then
                 If oldMaterialId <> xDt.Rows(i).Item("MaterialID") Then
                     strHTMLBuilder.Append("<tr>")
 
@@ -490,12 +490,12 @@ Partial Public Class Inventory_PrefinishStockReport
             strHTML = No_Row & "."
             strHTMLBuilder.Append("<td style=""text-align:center;"">" & strHTML & "</td>")
 
-            If Not isDiffDisplay Then
+            If Not displayByDate Then
                 strHTML = HttpUtility.HtmlEncode(xDt.Rows(i).Item("MaterialCode"))
                 strHTMLBuilder.Append("<td style=""text-align:left;"">" & strHTML & "</td>")
             Else
-                Dim travelDocumentDate As DateTime = CDate(xDt.Rows(i).Item("DocumentDate"))
-                strHTML = travelDocumentDate.ToString(formatObject.DateFormat, InvC)
+                Dim documentDate As DateTime = CDate(xDt.Rows(i).Item("DocumentDate"))
+                strHTML = documentDate.ToString(formatObject.DateFormat, InvC)
                 strHTMLBuilder.Append("<td style=""text-align:left;"">" & strHTML & "</td>")
             End If
 
@@ -622,7 +622,7 @@ Partial Public Class Inventory_PrefinishStockReport
     End Function
 #End Region
 
-#Region "Initial Purchase Stock Report Column"
+#Region "Initial Prefinish Stock Report Column"
     Private Sub InitialPrefinishStockReportColumn()
         Dim no_Prefinish As Integer
         Dim no_left As Integer
